@@ -5,32 +5,9 @@ Imports System.Web.UI.WebControls
 Namespace ASP
     Public Class logins_loginad_aspx
         Inherits Global.logins_loginad
+        Implements System.Web.SessionState.IRequiresSessionState
 
         Private Const EnterKeyScript As String = "if (event.keyCode == 13) { clickLogonButton(); return false; }"
-
-        Protected WithEvents litHead As Global.System.Web.UI.WebControls.Literal
-
-        Protected WithEvents Head1 As Global.System.Web.UI.HtmlControls.HtmlHead
-
-        Protected WithEvents DialogTitleLabel As Global.System.Web.UI.WebControls.Label
-
-        Protected WithEvents Logo As Global.System.Web.UI.HtmlControls.HtmlImage
-
-        Protected WithEvents ShowDomains As Global.System.Web.UI.HtmlControls.HtmlGenericControl
-
-        Protected WithEvents HideDomains As Global.System.Web.UI.HtmlControls.HtmlGenericControl
-
-        Protected WithEvents UserID2 As Global.System.Web.UI.WebControls.TextBox
-
-        Protected WithEvents Password As Global.System.Web.UI.WebControls.TextBox
-
-        Protected WithEvents LogonButton As Global.System.Web.UI.WebControls.LinkButton
-
-        Protected WithEvents StatusLabel As Global.System.Web.UI.WebControls.Label
-
-        Protected WithEvents LogonButton2 As Global.System.Web.UI.WebControls.LinkButton
-
-        Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
 
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/logins/loginad.aspx"
@@ -369,7 +346,9 @@ Namespace ASP
         Protected Overrides Sub FrameworkInitialize()
             MyBase.FrameworkInitialize()
             BuildControlTree(Me)
+#If Not MONO Then
             Me.ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
+#End If
         End Sub
 
         Public Overrides Function GetTypeHashCode() As Integer
