@@ -80,9 +80,6 @@ Public Class LoginTests
         Assert.Contains(browser.Delta, Function(d) d(0) = "scriptStartupBlock" AndAlso d(2).Contains("clickLogonButton2();"))
 
         Dim expired As New Browser(Site)
-        For Each field In browser.Fields
-            expired.Fields(field.Key) = field.Value
-        Next
         expired.Open()
         expired.Cookies.GetCookies(New Uri(Site.Url))("ASP.NET_SessionId").Expired = True
         expired.Click("LogonButton")
