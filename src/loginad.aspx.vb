@@ -48,9 +48,9 @@ Public Class logins_loginad
             ' this page.
             CheckCorrectAuthenticationPage()
 
-            ' Lockout triggers when the session failure count equals the configured attempt limit.
+            ' Lockout triggers when the session failure count reaches the configured attempt limit.
             ' The same check follows every failed attempt.
-            If Session("LoginFailureCount") = Session("BruteForceAttempts") Then
+            If Session("LoginFailureCount") >= Session("BruteForceAttempts") Then
                 System.Web.HttpContext.Current.Response.Redirect("/error/bruteforcelockout.aspx", True)
             End If
 
@@ -304,7 +304,7 @@ Public Class logins_loginad
                     Session("Authenticated") = ""
                     Authenticate.SendFailedLoginAttemptAlert(UserNameEntered, "Local Account")
 
-                    If Session("LoginFailureCount") = Session("BruteForceAttempts") Then
+                    If Session("LoginFailureCount") >= Session("BruteForceAttempts") Then
                         System.Web.HttpContext.Current.Response.Redirect("/error/bruteforcelockout.aspx", True)
                     End If
 
@@ -351,36 +351,39 @@ Public Class logins_loginad
             Dim username As String = strArrayAD(1)
             ADDomainNetBIOS = strArrayAD(0)
             Dim MDSCon As OleDb.OleDbConnection
-            Dim cmd As OleDb.OleDbCommand
-            Dim reader As OleDb.OleDbDataReader
+            Dim cmd As OleDb.OleDbCommand = Nothing
+            Dim reader As OleDb.OleDbDataReader = Nothing
 
             ' The OLE DB provider is prepended to the configured connection string.
             MDSCon = New OleDb.OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-            MDSCon.Open()
-            sql = "SELECT * FROM [ADDomains] WHERE (ADDomainNetBIOS = ?) ORDER BY DefaultDomain ASC"
-            cmd = New OleDb.OleDbCommand(sql, MDSCon)
-            ' OLE DB parameters are positional "?" markers, so the order they are added matters,
-            ' not the name.
-            cmd.Parameters.AddWithValue("@ADDomainNetBIOS", ADDomainNetBIOS)
+            Try
+                MDSCon.Open()
+                sql = "SELECT * FROM [ADDomains] WHERE (ADDomainNetBIOS = ?) ORDER BY DefaultDomain ASC"
+                cmd = New OleDb.OleDbCommand(sql, MDSCon)
+                ' OLE DB parameters are positional "?" markers, so the order they are added matters,
+                ' not the name.
+                cmd.Parameters.AddWithValue("@ADDomainNetBIOS", ADDomainNetBIOS)
 
-            reader = cmd.ExecuteReader()
+                reader = cmd.ExecuteReader()
 
-            If reader.HasRows Then
-                ' If several rows match, the values from the last row read are the ones used.
-                Do While reader.Read()
-                    ADDomainLDAP = reader("ADDomainLDAP")
-                    FQDN = reader("FQDN")
-                    ' When the domain's LDAP column is "False", the connection switches to SSL on
-                    ' port 636.
-                    If reader("LDAP").ToString = "False" Then
-                        portNumber = 2
-                        FQDN = FQDN & ":636"
-                    End If
-                Loop
-            End If
-            reader.Dispose()
-            cmd.Dispose()
-            MDSCon.Dispose()
+                If reader.HasRows Then
+                    ' If several rows match, the values from the last row read are the ones used.
+                    Do While reader.Read()
+                        ADDomainLDAP = reader("ADDomainLDAP")
+                        FQDN = reader("FQDN")
+                        ' When the domain's LDAP column is "False", the connection switches to SSL on
+                        ' port 636.
+                        If reader("LDAP").ToString = "False" Then
+                            portNumber = 2
+                            FQDN = FQDN & ":636"
+                        End If
+                    Loop
+                End If
+            Finally
+                If reader IsNot Nothing Then reader.Dispose()
+                If cmd IsNot Nothing Then cmd.Dispose()
+                MDSCon.Dispose()
+            End Try
 
             ADPath = "LDAP://" & FQDN
 
@@ -392,7 +395,7 @@ Public Class logins_loginad
                 entry = New System.DirectoryServices.DirectoryEntry(ADPath, UserNameEntered, Password.Text, CType(portNumber, AuthenticationTypes))
 
                 Dim obj As Object
-                Dim searcher As DirectorySearcher
+                Dim searcher As DirectorySearcher = Nothing
 
                 Try
                     ' Empty passwords are refused without contacting the directory. An LDAP bind
@@ -426,6 +429,9 @@ Public Class logins_loginad
                     Session("HomePage_Records") = Nothing
                     valid = False
                     failedLogonMessage = "Login failed - please check user name or password"
+                Finally
+                    If searcher IsNot Nothing Then searcher.Dispose()
+                    entry.Dispose()
                 End Try
 
                 If valid Then
@@ -445,7 +451,7 @@ Public Class logins_loginad
                     Session("HomePage_Records") = Nothing
                     Authenticate.SendFailedLoginAttemptAlert(UserNameEntered, "Active Directory")
 
-                    If Session("LoginFailureCount") = Session("BruteForceAttempts") Then
+                    If Session("LoginFailureCount") >= Session("BruteForceAttempts") Then
                         System.Web.HttpContext.Current.Response.Redirect("/error/bruteforcelockout.aspx", True)
                     End If
 
@@ -503,7 +509,7 @@ Public Class logins_loginad
             Session("HomePage_Records") = Nothing
             Authenticate.SendFailedLoginAttemptAlert(UserNameEntered, "Active Directory")
 
-            If Session("LoginFailureCount") = Session("BruteForceAttempts") Then
+            If Session("LoginFailureCount") >= Session("BruteForceAttempts") Then
                 System.Web.HttpContext.Current.Response.Redirect("/error/bruteforcelockout.aspx", True)
             End If
         End If

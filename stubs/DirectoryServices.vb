@@ -16,6 +16,7 @@ Namespace System.DirectoryServices
     End Enum
 
     Public Class DirectoryEntry
+        Inherits ComponentModel.Component
 
         Friend ReadOnly Host As String
         Private ReadOnly UserName As String
@@ -56,6 +57,7 @@ Namespace System.DirectoryServices
     End Class
 
     Public Class DirectorySearcher
+        Inherits ComponentModel.Component
 
         Private ReadOnly Entry As DirectoryEntry
 

@@ -119,6 +119,8 @@ Public Class LoginTests
 
         browser.Logon("bob", "wrong")
         Assert.Equal("/error/bruteforcelockout.aspx", browser.Redirect)
+        browser.Logon("bob", "wrong again")
+        Assert.Equal("/error/bruteforcelockout.aspx", browser.Redirect)
         browser.Open()
         Assert.Equal("/error/bruteforcelockout.aspx", browser.Location)
     End Sub
@@ -176,6 +178,10 @@ Public Class LoginTests
         browser.Logon("nowhere\alice", "Wonder 1")
         Assert.Contains(">Login failed - error querying Active Directory<", browser.Status)
         Assert.Equal(2L, Site.Scalar("SELECT COUNT(*) FROM Auditing"))
+        browser.Logon("corp\alice", "Wonder")
+        Assert.Equal("/error/bruteforcelockout.aspx", browser.Redirect)
+        browser.Logon("corp\alice", "Wonder")
+        Assert.Equal("/error/bruteforcelockout.aspx", browser.Redirect)
     End Sub
 
     <Fact>
