@@ -214,7 +214,7 @@ Public Class logins_loginad
 
 
     Protected Sub LogonButton2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LogonButton2.Click
-        Dim boolADAccount As Boolean
+        Dim boolLocalAccount As Boolean
         Dim UserNameEntered As String
 
         If Session("ShowDomainsLoginScreens") = True Then
@@ -229,28 +229,28 @@ Public Class logins_loginad
         End If
 
         UserNameEntered = ""
-        boolADAccount = False
+        boolLocalAccount = False
 
 
         If Session("ShowDomainsLoginScreens") = True Then
-            ' In domain mode a True boolADAccount means the "Local Login Account\" prefix was
-            ' chosen, and the local-account branch below runs.
+            ' In domain mode, choosing the "Local Login Account\" prefix makes this a local-account
+            ' login, and the local-account branch below runs.
             UserNameEntered = LCase(UserID.SearchContext.SelectedItem.Text + UserID.Text)
             If UserNameEntered.Contains("local login account") Then
-                boolADAccount = True
+                boolLocalAccount = True
             End If
         Else
             UserNameEntered = LCase(UserID2.Text)
             ' Without domain mode, a name with "\" or "@" goes to directory authentication. A
             ' plain name is checked as a local account.
             If UserNameEntered.Contains("\") Or UserNameEntered.Contains("@") Then
-                boolADAccount = False
+                boolLocalAccount = False
             Else
-                boolADAccount = True
+                boolLocalAccount = True
             End If
         End If
 
-        If boolADAccount = False Then
+        If boolLocalAccount = False Then
             AuthenticateAD()
         Else
 
