@@ -320,7 +320,7 @@ Public Class logins_loginad
     Sub AuthenticateAD()
         Dim failedLogonMessage As String = ""
         Dim sql As String = ""
-        Dim portNumber As Integer = 1
+        Dim authenticationType As AuthenticationTypes = AuthenticationTypes.Secure
         Dim SQLDomain As String = ""
         Dim valid As Boolean = False
         Dim ADGroup As String = ""
@@ -374,7 +374,7 @@ Public Class logins_loginad
                         ' When the domain's LDAP column is "False", the connection switches to SSL on
                         ' port 636.
                         If reader("LDAP").ToString = "False" Then
-                            portNumber = 2
+                            authenticationType = AuthenticationTypes.SecureSocketsLayer
                             FQDN = FQDN & ":636"
                         End If
                     Loop
@@ -390,9 +390,8 @@ Public Class logins_loginad
             If Not ADDomainLDAP = "" Then
 
                 Dim entry As System.DirectoryServices.DirectoryEntry
-                ' portNumber is cast to AuthenticationTypes: 1 is Secure and 2 is
-                ' SecureSocketsLayer. The SSL value goes with the ":636" port added above.
-                entry = New System.DirectoryServices.DirectoryEntry(ADPath, UserNameEntered, Password.Text, CType(portNumber, AuthenticationTypes))
+                ' The SecureSocketsLayer value goes with the ":636" port added above.
+                entry = New System.DirectoryServices.DirectoryEntry(ADPath, UserNameEntered, Password.Text, authenticationType)
 
                 Dim obj As Object
                 Dim searcher As DirectorySearcher = Nothing
