@@ -29,7 +29,7 @@ Public Class logins_loginad
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not Page.IsPostBack Then
             ' Session.Timeout is in minutes, so 1440 is 24 hours.
-            Session.Timeout = "1440"
+            Session.Timeout = 1440
             litHead.Text = Environment.NewLine & Common.ReturnCSSStyling()
 
             SystemSetting.CheckMaintenanceModeStatus(False)
@@ -67,7 +67,7 @@ Public Class logins_loginad
                 End If
 
                 ' Item returns Nothing when the key is absent. "" is passed instead so
-                ' QueryADDomains can call ToString on it.
+                ' QueryADDomains can call ToLower on it.
                 If Not cookieValue Is Nothing Then
                     QueryADDomains(cookieValue)
                 Else
@@ -81,7 +81,7 @@ Public Class logins_loginad
             If Session("AutoPopManualUserID") = True Then
                 If Session("ShowDomainsLoginScreens") = True Then
                     Dim strIn As String = Session("UserID")
-                    Dim mStrArray() As String = strIn.ToString.Split("\")
+                    Dim mStrArray() As String = strIn.Split("\")
                     UserID.Text = mStrArray(1)
                 Else
                     ' LOGON_USER is the name supplied by Windows authentication, lowercased to
@@ -110,7 +110,7 @@ Public Class logins_loginad
     Sub QueryADDomains(ByVal CookieDomain As String)
 
         Dim countnumber As Integer = 0
-        Dim DT As New DataTable
+        Dim DT As DataTable
         Dim SearchContextItemDefault As SearchContextItem
         Dim defaultRow As Integer = 0
         Dim defaultSet As Boolean = False
@@ -123,7 +123,7 @@ Public Class logins_loginad
 
                 ' The comparison ignores case. countnumber follows the order items are added, so
                 ' defaultRow is that domain's index in SearchContext.
-                If CookieDomain.ToString().ToLower() = row("ADDomainNetBIOS").ToString().ToLower() Then
+                If CookieDomain.ToLower() = row("ADDomainNetBIOS").ToString().ToLower() Then
                     defaultRow = countnumber
                     defaultSet = True
                 End If
@@ -209,7 +209,7 @@ Public Class logins_loginad
         ' The credential check is not done here. The startup script calls clickLogonButton2() on
         ' the client, and LogonButton2_Click performs the check.
         Dim myScript As String = "clickLogonButton2();"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow", myScript.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow", myScript, True)
     End Sub
 
 
@@ -321,9 +321,7 @@ Public Class logins_loginad
         Dim failedLogonMessage As String = ""
         Dim sql As String = ""
         Dim authenticationType As AuthenticationTypes = AuthenticationTypes.Secure
-        Dim SQLDomain As String = ""
         Dim valid As Boolean = False
-        Dim ADGroup As String = ""
         Dim ADDomainLDAP As String = ""
         Dim ADDomainNetBIOS As String = ""
         Dim FQDN As String = ""
