@@ -111,15 +111,15 @@ Public Class logins_loginad
 
         Dim countnumber As Integer = 0
         Dim DT As DataTable
-        Dim SearchContextItemDefault As SearchContextItem
+        Dim DomainItem As SearchContextItem
         Dim defaultRow As Integer = 0
         Dim defaultSet As Boolean = False
 
         DT = Passwordstate.ActiveDirectory.QueryADDomainsSortedDefaultDomain("True")
         If DT.Rows.Count > 0 Then
             For Each row As DataRow In DT.Rows
-                SearchContextItemDefault = New SearchContextItem(row("ADDomainNetBIOS").ToString() & "\", row("ADDomainNetBIOS").ToString())
-                UserID.SearchContext.Items.Add(SearchContextItemDefault)
+                DomainItem = New SearchContextItem(row("ADDomainNetBIOS").ToString() & "\", row("ADDomainNetBIOS").ToString())
+                UserID.SearchContext.Items.Add(DomainItem)
 
                 ' The comparison ignores case. countnumber follows the order items are added, so
                 ' defaultRow is that domain's index in SearchContext.
@@ -133,8 +133,8 @@ Public Class logins_loginad
         End If
         DT.Dispose()
 
-        Dim AdminRoleItem As SearchContextItem = New SearchContextItem("Local Login Account\", "")
-        UserID.SearchContext.Items.Add(AdminRoleItem)
+        Dim LocalLoginItem As SearchContextItem = New SearchContextItem("Local Login Account\", "")
+        UserID.SearchContext.Items.Add(LocalLoginItem)
 
         ' With no cookie value, SelectedIndex is left unset.
         If CookieDomain <> "" Then
